@@ -22,7 +22,7 @@ Public Class Form1
             AddHandler client.DownloadProgressChanged, AddressOf Client_DownloadProgressChanged
             AddHandler client.DownloadFileCompleted, AddressOf Client_DownloadFileCompleted
 
-            Dim url As String = "https://descarga.example/paquete/Paquete.zip"
+            Dim url As String = My.Settings.DownloadUrl
 
             client.DownloadFileAsync(New Uri(url), downloadPath)
         End Using
