@@ -34,6 +34,12 @@ Public Class Form1
     End Sub
 
     Private Sub Client_DownloadFileCompleted(sender As Object, e As AsyncCompletedEventArgs)
+        If e.Cancelled OrElse e.Error IsNot Nothing Then
+            MessageBox.Show($"Error durante la descarga: {e.Error?.Message}", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LabelStatus.Text = "Error en descarga"
+            Return
+        End If
+
         LabelStatus.Text = "Descarga completada. Preparando extracción..."
 
         Try
@@ -64,6 +70,8 @@ Public Class Form1
                         If Not String.IsNullOrEmpty(directoryPath) AndAlso Not Directory.Exists(directoryPath) Then
                             Directory.CreateDirectory(directoryPath)
                         End If
+
+                        If String.IsNullOrEmpty(entry.Name) Then Continue For ' Folder entry: its folder is created above
 
                         entry.ExtractToFile(destinationPath, True) ' Overwrite existing files
                     Next

@@ -39,6 +39,8 @@ Public Class PruebasForm1
             For Each nombre As String In entradas
                 If nombre = "lanrelin26.exe" Then
                     zip.CreateEntryFromFile(Path.Combine(stubs, "paquete", nombre), nombre)
+                ElseIf nombre.EndsWith("/") Then
+                    zip.CreateEntry(nombre)
                 Else
                     Using escritor As New StreamWriter(zip.CreateEntry(nombre).Open())
                         escritor.Write("nueva " & nombre)
@@ -50,13 +52,13 @@ Public Class PruebasForm1
 
     ' Serves the package from the stand-in server, clicks the button and lets the form's events run,
     ' closing each dialog that it opens, until the status no longer says that work goes on.
-    Private Sub Actualizar()
+    Private Sub Actualizar(Optional ruta As String = "/paquete/Paquete.zip")
         servidor = Process.Start(New ProcessStartInfo(Path.Combine(stubs, "servidor.exe"), $"18080 ""{paquete}""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         servidor.StandardOutput.ReadLine()
         Mostrar()
         ' Mono reads no test assembly's config: DownloadUrl is pointed at the stand-in server here.
         Dim ajustes As Configuration.ApplicationSettingsBase = GetType(Form1).Assembly.GetType("vellevik.My.MySettings").GetProperty("Default").GetValue(Nothing)
-        ajustes("DownloadUrl") = "http://127.0.0.1:18080/paquete/Paquete.zip"
+        ajustes("DownloadUrl") = "http://127.0.0.1:18080" & ruta
         Using cierre As New Timer With {.Interval = 100, .Enabled = True}
             AddHandler cierre.Tick, Sub()
                                         For Each dialogo As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).ToList()
@@ -93,7 +95,7 @@ Public Class PruebasForm1
     <Fact>
     Public Sub GuardaLaBaseViejaExtraeYArranca()
         File.WriteAllText(Path.Combine(carpeta, "lanrelin26.mdb"), "vieja")
-        CrearPaquete("lanrelin26.exe", "lanrelin26.mdb", "datos/leeme.txt")
+        CrearPaquete("lanrelin26.exe", "lanrelin26.mdb", "datos/", "datos/leeme.txt")
         Actualizar()
         Assert.Equal("Aplicación iniciada", estado.Text)
         Assert.Equal(100, barra.Value)
@@ -104,6 +106,19 @@ Public Class PruebasForm1
         Assert.Equal("nueva datos/leeme.txt", File.ReadAllText(Path.Combine(carpeta, "datos", "leeme.txt")))
         Esperar(Function() File.Exists(Path.Combine(carpeta, "lanrelin26.log")))
         Assert.True(File.Exists(Path.Combine(carpeta, "lanrelin26.log")))
+    End Sub
+
+    <Fact>
+    Public Sub UnaDescargaFallidaNoTocaLaBase()
+        File.WriteAllText(Path.Combine(carpeta, "lanrelin26.mdb"), "vieja")
+        CrearPaquete("lanrelin26.exe")
+        File.Copy(paquete, Path.Combine(carpeta, "lanrelin26.zip"))
+        Actualizar("/no/existe.zip")
+        Assert.Equal({"Error"}, dialogos)
+        Assert.Equal("Error en descarga", estado.Text)
+        Assert.Equal("vieja", File.ReadAllText(Path.Combine(carpeta, "lanrelin26.mdb")))
+        Assert.Empty(Directory.GetFiles(carpeta, "lanrelin26_*.mdb"))
+        Assert.False(File.Exists(Path.Combine(carpeta, "lanrelin26.log")))
     End Sub
 
     <Fact>
